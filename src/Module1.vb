@@ -148,8 +148,13 @@ Module Module1
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     '下载文件
     Public Function DownloadFile(ByVal Url As String, ByVal SaveFile As String) As Boolean
-
-
+        Try
+            Dim myWebClient As New WebClient
+            myWebClient.DownloadFile(Url, SaveFile)
+            DownloadFile = True
+        Catch ex As Exception
+            DownloadFile = False
+        End Try
     End Function
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
