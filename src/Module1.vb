@@ -75,6 +75,7 @@ Module Module1
             End While
 
         Catch ex As Exception
+            Throw
         Finally
             mqt.Close()
         End Try
@@ -102,17 +103,19 @@ Module Module1
         Try
             '----------------
             '下载
-            Dim myWebClient As New WebClient
-            Dim myStream As Stream = myWebClient.OpenRead(myUrl)
-            ' This is set after OpenRead, so the 6-second limit covers reads only, not connecting.
-            myStream.ReadTimeout = 6000
+            Using myWebClient As New WebClient
+                Using myStream As Stream = myWebClient.OpenRead(myUrl)
+                    ' This is set after OpenRead, so the 6-second limit covers reads only, not connecting.
+                    myStream.ReadTimeout = 6000
 
-            Dim remoteHTML As New StreamReader(myStream, System.Text.Encoding.GetEncoding("gb2312"))
-            Dim html As String = remoteHTML.ReadToEnd()
-            remoteHTML.Dispose()
-            '----------------
+                    Dim remoteHTML As New StreamReader(myStream, System.Text.Encoding.GetEncoding("gb2312"))
+                    Dim html As String = remoteHTML.ReadToEnd()
+                    remoteHTML.Dispose()
+                    '----------------
 
-            ReadWebCode = html
+                    ReadWebCode = html
+                End Using
+            End Using
 
 
         Catch ex As Exception

@@ -94,7 +94,7 @@ Public Class Module1Tests
     End Sub
 
     <Fact>
-    Public Sub DataQuestKeepsTheFirstIdOfEachNameAndIgnoresAFailedQuery()
+    Public Sub DataQuestKeepsTheFirstIdOfEachNameAndRaisesAFailedQuery()
         Dim mdb As String = Path.Combine(Application.StartupPath, "data.mdb")
         Using connection As New SqliteConnection("Data Source=" & mdb)
             connection.Open()
@@ -114,8 +114,7 @@ Public Class Module1Tests
             Assert.Equal(2, categories.Count)
             Assert.Equal("NewsID:3", categories("News"))
             Assert.Equal("TechID:4", categories("Tech"))
-            dataQuest("SELECT name, id FROM missing", categories)
-            Assert.Equal(2, categories.Count)
+            Assert.ThrowsAny(Of Exception)(Function() dataQuest("SELECT name, id FROM missing", categories))
         Finally
             File.Delete(mdb)
         End Try
