@@ -44,29 +44,29 @@ Module Module1
     Public Function dataQuest(ByVal mySql As String, ByRef myCollection As Collection) As Collection
         '--------------------------------
         'ADO.NET MSACCESS 必要 重要对象
-        Dim mqt As New OleDbConnection
-        Dim mqda As New OleDbDataAdapter
-        Dim mqto As New OleDbCommand
-        Dim mqdt As New DataSet
+        Dim myConnection As New OleDbConnection
+        Dim myAdapter As New OleDbDataAdapter
+        Dim myCommand As New OleDbCommand
+        Dim myDataSet As New DataSet
         '--------------------------------
 
-        mqt.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password = <database-password>;Data Source= " + Application.StartupPath + "\data.mdb"
+        myConnection.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password = <database-password>;Data Source= " + Application.StartupPath + "\data.mdb"
 
-        mqto.CommandText = mySql
-        mqto.Connection = mqt
+        myCommand.CommandText = mySql
+        myCommand.Connection = myConnection
 
         Try
-            mqt.Close()
-            mqt.Open()
+            myConnection.Close()
+            myConnection.Open()
 
-            Dim mqty As OleDbDataReader
+            Dim myReader As OleDbDataReader
             Dim cateID As String
 
-            mqty = mqto.ExecuteReader()
-            While mqty.Read()
+            myReader = myCommand.ExecuteReader()
+            While myReader.Read()
                 ' Column 0 must be text. Column 1 may be any type.
-                Dim cateName As String = mqty.GetString(0)
-                cateID = CStr(mqty(1))
+                Dim cateName As String = myReader.GetString(0)
+                cateID = CStr(myReader(1))
 
                 ' The key is the bare name and the value is name plus id, e.g. "News" with id 3
                 ' stores "NewsID:3". Collection keys ignore case, and the first id seen for a name
@@ -77,7 +77,7 @@ Module Module1
         Catch ex As Exception
             Throw
         Finally
-            mqt.Close()
+            myConnection.Close()
         End Try
 
         Return myCollection
